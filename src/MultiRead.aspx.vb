@@ -44,7 +44,7 @@ Public Class MultiRead
 
         ' Initialize SoapClient and MetasysSystemSecureddataAccess
         SoapClient = DirectCast(Session("soapClient"), SoapClient30)
-        JALBERIOSecurity = DirectCast(Session("jalberioSecurity"), MSSDAAPI)
+        JCISecurity = DirectCast(Session("jciSecurity"), MSSDAAPI)
 
         ' get reference string from URL
         ref = Request.QueryString("ref")
