@@ -50,4 +50,22 @@ Public Class Login
         Session("loginSucceeded") = False
     End Sub
 
+    ''' <summary>
+    ''' Signs in to the site director with the typed account; the client and the security object
+    ''' then serve every page of the session.
+    ''' </summary>
+    Private Sub btnLogin_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLogin.Click
+        SoapClient = New SoapClient30
+        SoapClient.MSSoapInit("http://" & siteDirector & metasysLocation)
+        JALBERIOSecurity = New MSSDAAPI
+        If JALBERIOSecurity.CanConnect(SoapClient, userName.Text, userPassword.Text) Then
+            Session("soapClient") = SoapClient
+            Session("jciSecurity") = JALBERIOSecurity
+            Session("loginSucceeded") = True
+            Response.Redirect("mainPage.aspx")
+        Else
+            Response.Write("Login failed: the user name or password is wrong.")
+        End If
+    End Sub
+
 End Class

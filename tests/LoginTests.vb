@@ -1,0 +1,33 @@
+Imports Xunit
+
+Public Class LoginTests
+
+    <Fact>
+    Public Sub TheSampleAccountLandsOnTheMainPage()
+        Dim session As SiteSession = SiteSession.SignedIn()
+        Assert.Equal("/mainPage.aspx", session.Address.AbsolutePath)
+        Assert.Contains("<frame name=""tree"" src=""NavigationTree.aspx"">", session.Page)
+        Assert.Contains("<frame name=""content""", session.Page)
+    End Sub
+
+    <Fact>
+    Public Sub AWrongPasswordStaysRefused()
+        Dim session As New SiteSession()
+        session.GetPage("login.aspx")
+        session.Post("userName", "operator", "userPassword", "wrong", "btnLogin", "Log in")
+        Assert.Equal("/login.aspx", session.Address.AbsolutePath)
+        Assert.Contains("Login failed", session.Page)
+        Assert.Contains("log in</a> first", session.GetPage("mainPage.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub AnEmptyBoxIsStoppedByTheValidators()
+        Dim session As New SiteSession()
+        session.GetPage("login.aspx")
+        session.Post("userName", "operator", "userPassword", "", "btnLogin", "Log in")
+        Assert.Equal("/login.aspx", session.Address.AbsolutePath)
+        Assert.Contains("Enter a password.", session.Page)
+        Assert.DoesNotContain("Enter a user name.", session.Page)
+    End Sub
+
+End Class
