@@ -39,6 +39,11 @@ Public Class SiteSession
         Return Show(client.PostAsync(Address, New FormUrlEncodedContent(form)).Result)
     End Function
 
+    ''' <summary>The text of a page without its tags, every run of white space one space.</summary>
+    Public Shared Function TextOf(ByVal html As String) As String
+        Return Regex.Replace(Regex.Replace(html, "<[^>]*>", " "), "\s+", " ")
+    End Function
+
     Private Function Show(ByVal response As HttpResponseMessage) As String
         response.EnsureSuccessStatusCode()
         Address = response.RequestMessage.RequestUri
