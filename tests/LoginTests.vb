@@ -12,9 +12,7 @@ Public Class LoginTests
 
     <Fact>
     Public Sub AWrongPasswordStaysRefused()
-        Dim session As New SiteSession()
-        session.GetPage("login.aspx")
-        session.Post("userName", "operator", "userPassword", "wrong", "btnLogin", "Log in")
+        Dim session As SiteSession = SiteSession.SignIn("operator", "wrong")
         Assert.Equal("/login.aspx", session.Address.AbsolutePath)
         Assert.Contains("Login failed", session.Page)
         Assert.Contains("log in</a> first", session.GetPage("mainPage.aspx"))
@@ -22,9 +20,7 @@ Public Class LoginTests
 
     <Fact>
     Public Sub AnEmptyBoxIsStoppedByTheValidators()
-        Dim session As New SiteSession()
-        session.GetPage("login.aspx")
-        session.Post("userName", "operator", "userPassword", "", "btnLogin", "Log in")
+        Dim session As SiteSession = SiteSession.SignIn("operator", "")
         Assert.Equal("/login.aspx", session.Address.AbsolutePath)
         Assert.Contains("Enter a password.", session.Page)
         Assert.DoesNotContain("Enter a user name.", session.Page)

@@ -17,9 +17,13 @@ Public Class SiteSession
     End Sub
 
     Public Shared Function SignedIn() As SiteSession
+        Return SignIn("operator", "Sample1")
+    End Function
+
+    Public Shared Function SignIn(ByVal name As String, ByVal password As String) As SiteSession
         Dim session As New SiteSession()
         session.GetPage("login.aspx")
-        session.Post("userName", "operator", "userPassword", "Sample1", "btnLogin", "Log in")
+        session.Post("userName", name, "userPassword", password, "btnLogin", "Log in")
         Return session
     End Function
 
