@@ -64,7 +64,7 @@ Friend Class FullyQualifiedReference
         ' and "S:D/Folder.AV1" gives "AV1".
         If Me.itemRef.Length = 0 Then
             fragmentSpliter = ":"
-        ElseIf reference.IndexOf(".") = -1 Then
+        ElseIf Me.itemRef.IndexOf(".") = -1 Then
             fragmentSpliter = "/"
         Else
             fragmentSpliter = "."
@@ -134,7 +134,7 @@ Friend Class FullyQualifiedReference
             Return Me.devHostName
         End Get
         Set(ByVal value As String)
-            If (value Is Nothing) Or (value.Length = 0) Then
+            If (value Is Nothing) OrElse (value.Length = 0) Then
                 Throw New FormatException("Invalid format for DeviceHostName")
             End If
             Me.devHostName = value
@@ -149,7 +149,7 @@ Friend Class FullyQualifiedReference
             Return Me.siteHostName
         End Get
         Set(ByVal value As String)
-            If (value Is Nothing) Or (value.Length = 0) Then
+            If (value Is Nothing) OrElse (value.Length = 0) Then
                 Throw New FormatException("Invalid format for SiteServerHostName")
             End If
             Me.siteHostName = value

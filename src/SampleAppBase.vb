@@ -101,14 +101,16 @@ Public Class SampleAppBase
                 ' Trap the case where the device is offline or not responsive.  For these
                 ' cases the standard Metasys Call sequence (ling and all that good stuff
                 ' takes care of retries all by itself.
-                If coe.Message.IndexOf("JohnsonControls.MetasysIII.SiteDirector.DeviceNotOnlineException") > 0 Then
+                If coe.Message.IndexOf("JohnsonControls.MetasysIII.SiteDirector.DeviceNotOnlineException") >= 0 Then
 
                     ' Do something about offline node here
                     response = "<font color='red'><b><i>Device is offline.</i></b></font>"
+                Else
+                    errorCode = -1
                 End If
             End Try
         End If
-        ' Covers both an authentication failure and a nonzero ReadProperty code.
+        ' Covers an authentication failure, a nonzero ReadProperty code and any other COM error.
         If errorCode <> 0 Then
             response = "Not available"
         End If
