@@ -98,7 +98,7 @@ Public Class NavigationTree
         Dim metasysObject As ObjectInfo
         Dim siteReference As String
         Dim rawValue As String
-        Dim localCo As Double
+        Dim numericValue As Double
         Dim localUnit As String
         Dim strName As String
         Dim deviceName As String
@@ -127,7 +127,7 @@ Public Class NavigationTree
 
                     errorCode = Me.InitMethodAuthentication("ReadProperty", siteReference)
                     If errorCode = 0 Then
-                        errorCode = SoapClient.ReadProperty(siteReference, "Name", strName, localCo, localUnit, rawValue)
+                        errorCode = SoapClient.ReadProperty(siteReference, "Name", strName, numericValue, localUnit, rawValue)
 
                         If errorCode = 0 Then
                             methodName = Server.MapPath("jciMetasysNodes.js")
@@ -163,7 +163,7 @@ Public Class NavigationTree
                                         ' Each device has its own Try, so one failing device does
                                         ' not stop the remaining devices from being written.
                                         Try
-                                            errorCode = SoapClient.ReadProperty(metasysObject.Reference.ToString, "Name", deviceName, localCo, localUnit, rawValue)
+                                            errorCode = SoapClient.ReadProperty(metasysObject.Reference.ToString, "Name", deviceName, numericValue, localUnit, rawValue)
                                             ' A failed name read still writes the device, labelled
                                             ' by its index, for example "Device0".
                                             If errorCode <> 0 Then deviceName = "Device" & i.ToString

@@ -78,7 +78,7 @@ Public Class SampleAppBase
     ''' plain text to a matrix of bits and bytes</remarks>
     Public Function getPresentValue() As String
         Dim strName As String = "Present Value"
-        Dim localCo As Double
+        Dim numericValue As Double
         Dim localUnit As String
         Dim rawValue As String
         Dim response As String
@@ -96,7 +96,7 @@ Public Class SampleAppBase
             Try
                 ' Only the formatted value is used. The numeric, unit and raw outputs are
                 ' discarded.
-                errorCode = SoapClient.ReadProperty(ref, strName, response, localCo, localUnit, rawValue)
+                errorCode = SoapClient.ReadProperty(ref, strName, response, numericValue, localUnit, rawValue)
             Catch coe As COMException
                 ' Trap the case where the device is offline or not responsive.  For these
                 ' cases the standard Metasys Call sequence (ling and all that good stuff

@@ -39,13 +39,13 @@ Namespace MSSOAPLib30
         End Function
 
         Public Function ReadProperty(ByVal reference As String, ByVal name As String, ByRef value As String, _
-            ByRef co As Double, ByRef unit As String, ByRef raw As String) As Integer
+            ByRef numericValue As Double, ByRef unit As String, ByRef raw As String) As Integer
             Dim found As XmlElement = Director.FindProperty(Director.Find(reference), name)
             If found Is Nothing Then Return 1
             value = found.GetAttribute("value")
             raw = value
             unit = found.GetAttribute("unit")
-            Double.TryParse(value, NumberStyles.Float, CultureInfo.InvariantCulture, co)
+            Double.TryParse(value, NumberStyles.Float, CultureInfo.InvariantCulture, numericValue)
             Return 0
         End Function
 
