@@ -209,7 +209,7 @@ Public Class NavigationTree
             ' The writer is closed before the stream so its buffered text is flushed to the file.
             If Not sw Is Nothing Then sw.Close()
             sw = Nothing
-            If Not s Is Nothing Then s.close()
+            If Not s Is Nothing Then s.Close()
             s = Nothing
             Threading.Monitor.Exit(nodesFileLock)
         End Try
@@ -247,14 +247,12 @@ Public Class NavigationTree
                 Dim objItemReference As String
                 Dim objNodeLabel As String
                 Dim objFolderDepth As Integer
-                Dim tmpStr() As String
                 For i = 0 To UBound(children)
                     metasysObject = New ObjectInfo(children(i))
                     objItemReference = metasysObject.Reference.ItemReference
-                    tmpStr = objItemReference.Split(CChar("."))
                     ' The depth is one more than the number of dot-separated parts. For example
                     ' "a.b" gives 2 parts and depth 3, written as aux3 under aux2.
-                    objFolderDepth = tmpStr.Length + 1
+                    objFolderDepth = objItemReference.Split("."c).Length + 1
                     objNodeLabel = HttpUtility.HtmlEncode(metasysObject.Reference.LastFragment)
 
                     ' recurse until you get to the last (object) node of the path

@@ -12,10 +12,9 @@ Friend Class ObjectInfo
 #Region " Class Methods "
 
     Friend Sub New(ByVal rawInfo As String)
-        Dim tmp As String = rawInfo
         ' Fewer than three comma fields throws IndexOutOfRangeException, fields after the third
         ' are ignored, and a comma inside the reference shifts every field.
-        Dim arr() As String = tmp.Split(CChar(","))
+        Dim arr() As String = rawInfo.Split(","c)
         ref = New FullyQualifiedReference(arr(0))
         nodeClass = arr(1)
         objType = arr(2)
